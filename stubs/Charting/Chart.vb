@@ -49,9 +49,9 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             Return Not Double.IsNaN(v) AndAlso Not Double.IsInfinity(v)
         End Function
 
-        ' Turns the data range into the axis range; returns the label step.
+        ' Turns the data range into the axis range; returns where the labels go.
         Private Shared Function FitRange(axis As Axis, ByRef lo As Double, ByRef hi As Double,
-                                         fromZero As Boolean, isDate As Boolean) As Double
+                                         fromZero As Boolean, isDate As Boolean) As List(Of Double)
             If Not Finite(lo) Then lo = 0 : hi = 1
             If fromZero Then lo = Math.Min(lo, 0) : hi = Math.Max(hi, 0)
             Dim pad = (hi - lo) * 0.05
@@ -62,7 +62,7 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             Dim stp = (hi - lo) / 5
             If Not isDate Then ' the set interval, else 1, 2, 2.5 or 5 times a power of ten
                 Dim m = Math.Pow(10, Math.Floor(Math.Log10(stp)))
-                stp = If(axis.Interval > 0, axis.Interval, m * If(stp <= 2 * m, 2, If(stp <= 2.5 * m, 2.5, If(stp <= 5 * m, 5, 10))))
+                stp = If(axis.Interval > 0, axis.Interval, m * If(stp <= m, 1, If(stp <= 2 * m, 2, If(stp <= 2.5 * m, 2.5, If(stp <= 5 * m, 5, 10)))))
                 If Double.IsNaN(axis.Minimum) Then lo = Math.Floor(lo / stp) * stp
                 If Double.IsNaN(axis.Maximum) Then hi = Math.Ceiling(hi / stp) * stp
             End If
@@ -70,17 +70,11 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             If Finite(axis.Maximum) Then hi = axis.Maximum
             If Not (hi > lo) Then hi = lo + 1
             If Not (stp > 0) OrElse (hi - lo) / stp > 50 Then stp = (hi - lo) / 5
-            Return stp
-        End Function
-
-        Private Shared Function Ticks(lo As Double, hi As Double, stp As Double) As List(Of Double)
-            Dim list As New List(Of Double)
-            Dim first = Math.Ceiling(lo / stp - 0.000001)
-            For k = 0 To 60
-                If (first + k) * stp > hi + stp * 0.000001 Then Exit For
-                list.Add((first + k) * stp)
-            Next
-            Return list
+            Dim ticks As New List(Of Double), first = Math.Ceiling(lo / stp - 0.000001)
+            While (first + ticks.Count) * stp <= hi + stp * 0.000001 AndAlso ticks.Count < 60
+                ticks.Add((first + ticks.Count) * stp)
+            End While
+            Return ticks
         End Function
 
         Private Shared Function Clamp(v As Double) As Single
@@ -107,17 +101,17 @@ Namespace System.Windows.Forms.DataVisualization.Charting
                     End If
                 Next
             Next
-            Dim yTicks = Ticks(yLo, yHi, FitRange(ay, yLo, yHi, ay.IsStartedFromZero, False))
-            Dim xTicks = Ticks(xLo, xHi, FitRange(ax, xLo, xHi, False, isDate))
+            Dim yTicks = FitRange(ay, yLo, yHi, ay.IsStartedFromZero, False)
+            Dim xTicks = FitRange(ax, xLo, xHi, False, isDate)
 
             ' Layout: the area's box, the legend at the right, room for the labels.
-            Dim font = Me.Font, fh = font.GetHeight(g), ink As New SolidBrush(ForeColor)
+            Dim fh = Font.GetHeight(g), ink As New SolidBrush(ForeColor)
             Dim legendW = 0.0F, labelW = 0.0F
             For Each s In Series
-                If Legends.Count > 0 Then legendW = Math.Max(legendW, g.MeasureString(LegendName(s), font).Width + 26)
+                If Legends.Count > 0 Then legendW = Math.Max(legendW, g.MeasureString(LegendName(s), Font).Width + 26)
             Next
             For Each v In yTicks
-                labelW = Math.Max(labelW, g.MeasureString(v.ToString("0.###"), font).Width)
+                labelW = Math.Max(labelW, g.MeasureString(v.ToString("0.###"), Font).Width)
             Next
             Dim ps = area.Position
             Dim box = If(ps.Auto, New RectangleF(0, 0, Width - legendW, Height),
@@ -132,13 +126,13 @@ Namespace System.Windows.Forms.DataVisualization.Charting
                 For Each v In yTicks
                     Dim y = mapY(v), t = v.ToString("0.###")
                     If ay.MajorGrid.Enabled Then g.DrawLine(penY, plot.Left, y, plot.Right, y)
-                    g.DrawString(t, font, ink, plot.Left - 3 - g.MeasureString(t, font).Width, y - fh / 2)
+                    g.DrawString(t, Font, ink, plot.Left - 3 - g.MeasureString(t, Font).Width, y - fh / 2)
                 Next
                 For Each v In xTicks
                     Dim x = mapX(v), t = v.ToString("0.###")
                     If isDate Then t = If(v > -657435 AndAlso v < 2958465, DateTime.FromOADate(v).ToString(fmt), "")
                     If ax.MajorGrid.Enabled Then g.DrawLine(penX, x, plot.Top, x, plot.Bottom)
-                    g.DrawString(t, font, ink, x - g.MeasureString(t, font).Width / 2, plot.Bottom + 3)
+                    g.DrawString(t, Font, ink, x - g.MeasureString(t, Font).Width / 2, plot.Bottom + 3)
                 Next
             End Using
             g.DrawRectangle(Pens.Gray, plot.X, plot.Y, plot.Width, plot.Height)
@@ -167,7 +161,7 @@ Namespace System.Windows.Forms.DataVisualization.Charting
                 Using brush As New SolidBrush(Colors(i Mod Colors.Length))
                     g.FillRectangle(brush, Width - legendW + 4, y + fh / 2 - 5, 10, 10)
                 End Using
-                g.DrawString(LegendName(Series(i)), font, ink, Width - legendW + 18, y)
+                g.DrawString(LegendName(Series(i)), Font, ink, Width - legendW + 18, y)
             Next
             ink.Dispose()
         End Sub

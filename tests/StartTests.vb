@@ -1,0 +1,53 @@
+Imports Practice2
+
+Public Class StartTests
+    Inherits TestBase
+
+    <Fact>
+    Sub LicenceChecksRefuseAFreshPC()
+        OnUi(Sub()
+                 Dim license As CLicense = FieldOf(Form, "mLicense")
+                 Assert.True(license.ChkPCDate)
+                 Assert.False(license.ChkExpireDate)
+                 Assert.False(license.ChkSID)
+                 Assert.Equal(Practice2.My.Resources.LicenseString1, license.LicenseText)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Sub StepsAfterTheCheckShowTheDriverList()
+        OnUi(Sub()
+                 Laps(1118533, 25514325, 15.2, 14.8)
+                 [Call]("TimerUpdateView1_Tick")
+                 Assert.Equal(CDecoder.RaceModeType.Practice, Decoder.RaceMode)
+                 Assert.Equal(1, Form.DataGridView1.Rows.Count)
+                 Assert.Equal(14.8, Form.DataGridView1.Rows(0).Cells("BestLap").Value)
+                 Assert.Equal("1", Form.LabelDriverCount.Text)
+                 Assert.False(Decoder.DirtyFlg)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Sub ExportWritesTheDriverListAfterThePassword()
+        OnUi(Sub()
+                 Laps(1118533, 0, 15.2, 14.8)
+                 Sql("insert into m_tp(tp_no, class, driver_name, team) values(1118533, 'GT', 'Ann', 'Red')")
+                 [Call]("TimerUpdateView1_Tick")
+                 Dim desktop As String = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
+                 Directory.CreateDirectory(desktop)
+                 Dim file As String = Path.Combine(desktop, FormMain.ValidFileName("list_< ALL >.txt"))
+                 IO.File.Delete(file)
+
+                 Answer(Password("wrong"), Reply(DialogResult.OK))
+                 [Call]("LabelDriverCount_Click")
+                 Assert.False(IO.File.Exists(file))
+                 Assert.Equal(Practice2.My.Resources.MainString1, Boxes(0))
+
+                 Answer(Password("0000"), Reply(DialogResult.OK))
+                 [Call]("LabelDriverCount_Click")
+                 Assert.Equal("1118533" + vbTab + "Ann" + vbTab + vbTab + "Red" + vbTab + 14.8.ToString("n3") + vbTab + 999.999.ToString("n3") + vbTab + "GT" + vbCrLf, IO.File.ReadAllText(file))
+                 Assert.Equal("Export Finish", Boxes(1))
+             End Sub)
+    End Sub
+
+End Class

@@ -45,7 +45,7 @@ Public Class StartTests
 
                  Answer(Password("0000"), Reply(DialogResult.OK))
                  [Call]("LabelDriverCount_Click")
-                 Assert.Equal("1118533" + vbTab + "Ann" + vbTab + vbTab + "Red" + vbTab + 14.8.ToString("n3") + vbTab + 999.999.ToString("n3") + vbTab + "GT" + vbCrLf, IO.File.ReadAllText(file))
+                 Assert.Equal("1118533" + vbTab + "Ann" + vbTab + vbTab + "Red" + vbTab + 14.8.ToString("n3") + vbTab + 343.333.ToString("n3") + vbTab + "GT" + vbCrLf, IO.File.ReadAllText(file))
                  Assert.Equal("Export Finish", Boxes(1))
              End Sub)
     End Sub

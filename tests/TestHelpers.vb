@@ -23,7 +23,7 @@ Public MustInherit Class TestBase
     ''' <summary>The texts of the message boxes shown, in order.</summary>
     Protected Boxes As New List(Of String)
     Dim mAnswers As New Queue(Of Action(Of Form))
-    Dim mLastAnswered As Form
+    Dim mAnswered As New List(Of Form)
     Dim WithEvents mAnswerTimer As System.Windows.Forms.Timer
 
     Shared Sub New()
@@ -175,10 +175,11 @@ Public MustInherit Class TestBase
     End Sub
 
     Private Sub mAnswerTimer_Tick(sender As Object, e As EventArgs) Handles mAnswerTimer.Tick
-        If mLastAnswered IsNot Nothing AndAlso mLastAnswered.Visible Then Return
-        Dim top As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible And f.Modal)
+        ' A dialog answered stays answered while it shows; an answer may open a nested dialog.
+        mAnswered.RemoveAll(Function(f) Not f.Visible)
+        Dim top As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible And f.Modal And Not mAnswered.Contains(f))
         If top Is Nothing Then Return
-        mLastAnswered = top
+        mAnswered.Add(top)
         If top.GetType().Name = "MessageBoxForm" Then
             Boxes.Add(top.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(top))
         End If

@@ -15,6 +15,17 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Sub PCDateEarlierThanLastUseFailsTheCheck()
+        OnUi(Sub()
+                 Dim license As CLicense = FieldOf(Form, "mLicense")
+                 Sql("insert into last_use(use_time) values(@p0)", Now.AddDays(1).ToString("yyyy-MM-dd HH:mm:ss"))
+                 Assert.False(license.ChkPCDate)
+                 license.SetLastUse()
+                 Assert.True(license.ChkPCDate)
+             End Sub)
+    End Sub
+
+    <Fact>
     Sub StepsAfterTheCheckShowTheDriverList()
         OnUi(Sub()
                  Laps(1118533, 25514325, 15.2, 14.8)
@@ -47,6 +58,43 @@ Public Class StartTests
                  [Call]("LabelDriverCount_Click")
                  Assert.Equal("1118533" + vbTab + "Ann" + vbTab + vbTab + "Red" + vbTab + 14.8.ToString("n3") + vbTab + 343.333.ToString("n3") + vbTab + "GT" + vbCrLf, IO.File.ReadAllText(file))
                  Assert.Equal("Export Finish", Boxes(1))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Sub ShutdownSavesClosesPortEndsSessionsAndClosesDBs()
+        OnUi(Sub()
+                 Laps(1118533, 0, 15.2)
+                 Form.CheckBoxToday.Checked = False
+                 Answer(Reply(DialogResult.Yes))
+                 Dim e As New FormClosingEventArgs(CloseReason.UserClosing, False)
+                 [Call]("FormMain_FormClosing", Nothing, e)
+                 Assert.False(e.Cancel)
+                 Assert.Equal(Practice2.My.Resources.MainString2, Boxes(0))
+                 Assert.Equal(ConnectionState.Closed, Decoder.DBConnectionLap.State)
+                 Assert.Equal(ConnectionState.Closed, Decoder.DBConnectionNoise.State)
+                 Decoder.DBOpen()
+                 Settings.Reload()
+                 Assert.False(Settings.showNewDataOnly)
+                 Assert.Equal(0L, Scalar("select sum(run_flg) from session_h"))
+                 Assert.Equal(1L, Scalar("select count(*) from last_use"))
+                 Assert.Equal(1L, Scalar("select count(*) from pg_log where message = 'END' and posted = 1"))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Sub ShutdownRefusedByPasswordOrNo()
+        OnUi(Sub()
+                 Settings.shutdownPasswd = True
+                 Answer(Password("wrong"), Reply(DialogResult.OK), Password("0000"), Reply(DialogResult.No))
+                 For Each expected As String In {Practice2.My.Resources.MainString1, Practice2.My.Resources.MainString2}
+                     Dim e As New FormClosingEventArgs(CloseReason.UserClosing, False)
+                     [Call]("FormMain_FormClosing", Nothing, e)
+                     Assert.True(e.Cancel)
+                     Assert.Equal(expected, Boxes.Last)
+                 Next
+                 Assert.Equal(1L, Scalar("select count(*) from pg_log where message = 'Shutdown Password'"))
+                 Assert.Equal(ConnectionState.Open, Decoder.DBConnectionLap.State)
              End Sub)
     End Sub
 

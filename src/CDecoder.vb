@@ -170,6 +170,8 @@ Public Class CDecoder
         Try
             mPort = New SerialPort(pPortName, 9600, Parity.None, 8, StopBits.One)
             mPort.Open()
+            ' Records that queued while the port was closed are not passings of this run.
+            mPort.DiscardInBuffer()
             mLastRecv = Now
         Catch ex As Exception
             mPort = Nothing
@@ -408,7 +410,7 @@ Public Class CDecoder
 
     Private Shared Function Seconds(pMs As Object) As String
         If IsDBNull(pMs) Then Return "-"
-        Return (pMs / 1000).ToString("0.000")
+        Return (CDbl(pMs) / 1000).ToString("0.000")
     End Function
 
 End Class

@@ -11,7 +11,7 @@ Public Class DialogAbout
     End Sub
 
     Private Sub DialogAbout_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        LabelTitle.Text = Application.ProductName + "  " + Application.ProductVersion
+        LabelTitle.Text = My.Application.Info.ProductName + "  " + My.Application.Info.Version.ToString
     End Sub
 
     ''' <summary>

@@ -935,6 +935,8 @@ Public Class FormMain
             ChartLap2.Series(1).Points.Clear()
             Dim x As Integer
             For x = 0 To dataTable2.Rows.Count - 1
+                ' A session with only lap 0 has no AveLap (NULL) and is not plotted.
+                If IsDBNull(dataTable2.Rows(x)("AveLap")) Then Continue For
                 bestLap = dataTable2.Rows(x)("BestLap")
                 aveLap = dataTable2.Rows(x)("AveLap")
                 cont3 = dataTable2.Rows(x)("Cont3")

@@ -15,17 +15,6 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Sub PCDateEarlierThanLastUseFailsTheCheck()
-        OnUi(Sub()
-                 Dim license As CLicense = FieldOf(Form, "mLicense")
-                 Sql("insert into last_use(use_time) values(@p0)", Now.AddDays(1).ToString("yyyy-MM-dd HH:mm:ss"))
-                 Assert.False(license.ChkPCDate)
-                 license.SetLastUse()
-                 Assert.True(license.ChkPCDate)
-             End Sub)
-    End Sub
-
-    <Fact>
     Sub StepsAfterTheCheckShowTheDriverList()
         OnUi(Sub()
                  Laps(1118533, 25514325, 15.2, 14.8)

@@ -184,7 +184,10 @@ Public MustInherit Class TestBase
             Boxes.Add(top.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(top))
         End If
         If mAnswers.Count > 0 Then
-            mAnswers.Dequeue()(top)
+            ' Run after this tick returns: Mono does not fire a busy timer again, and an answer may
+            ' open a nested dialog that the next tick answers.
+            Dim answer As Action(Of Form) = mAnswers.Dequeue()
+            top.BeginInvoke(New Action(Sub() answer(top)))
         Else
             top.DialogResult = DialogResult.Cancel
         End If

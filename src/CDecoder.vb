@@ -138,7 +138,7 @@ Public Class CDecoder
     ''' <summary>
     ''' Runs pSql with the name/value pairs in pParams as its parameters and returns the rows changed.
     ''' </summary>
-    Private Shared Function Execute(pCon As SQLiteConnection, pSql As String, ParamArray pParams() As Object) As Integer
+    Friend Shared Function Execute(pCon As SQLiteConnection, pSql As String, ParamArray pParams() As Object) As Integer
         Using com As New SQLiteCommand(pSql, pCon)
             For i As Integer = 0 To pParams.Length - 2 Step 2
                 com.Parameters.AddWithValue(pParams(i), pParams(i + 1))
@@ -147,7 +147,10 @@ Public Class CDecoder
         End Using
     End Function
 
-    Private Shared Function Query(pCon As SQLiteConnection, pSql As String, ParamArray pParams() As Object) As DataTable
+    ''' <summary>
+    ''' Reads the rows of pSql, with the name/value pairs in pParams as its parameters.
+    ''' </summary>
+    Friend Shared Function Query(pCon As SQLiteConnection, pSql As String, ParamArray pParams() As Object) As DataTable
         Dim table As New DataTable
         Using adapter As New SQLiteDataAdapter(pSql, pCon)
             For i As Integer = 0 To pParams.Length - 2 Step 2

@@ -37,10 +37,7 @@ Public Class CLicense
     ''' False when the PC clock is earlier than the last use that SetLastUse stored.
     ''' </summary>
     Public Function ChkPCDate() As Boolean
-        Using com As New SQLiteCommand("select count(*) from last_use where use_time > @now", mCon)
-            com.Parameters.AddWithValue("@now", Now.ToString("yyyy-MM-dd HH:mm:ss"))
-            Return CInt(com.ExecuteScalar()) = 0
-        End Using
+        Return CDecoder.Query(mCon, "select count(*) from last_use where use_time > @now", "@now", Now.ToString("yyyy-MM-dd HH:mm:ss")).Rows(0)(0) = 0
     End Function
 
     ''' <summary>
@@ -68,10 +65,7 @@ Public Class CLicense
     End Function
 
     Public Sub SetLastUse()
-        Using com As New SQLiteCommand("delete from last_use; insert into last_use(use_time) values(@now)", mCon)
-            com.Parameters.AddWithValue("@now", Now.ToString("yyyy-MM-dd HH:mm:ss"))
-            com.ExecuteNonQuery()
-        End Using
+        CDecoder.Execute(mCon, "delete from last_use; insert into last_use(use_time) values(@now)", "@now", Now.ToString("yyyy-MM-dd HH:mm:ss"))
     End Sub
 
     ''' <summary>
@@ -88,22 +82,14 @@ Public Class CLicense
         End Try
         Dim rtn As Integer = CInt(reply(0))
         If rtn = 0 Then
-            Using com As New SQLiteCommand("insert into license(sid, pass_code, expire_date, regist_time) values(@sid, @passCode, @expireDate, @now)", mCon)
-                com.Parameters.AddWithValue("@sid", reply(1).Trim)
-                com.Parameters.AddWithValue("@passCode", pPassCode)
-                com.Parameters.AddWithValue("@expireDate", reply(2).Trim)
-                com.Parameters.AddWithValue("@now", Now.ToString("yyyy-MM-dd HH:mm:ss"))
-                com.ExecuteNonQuery()
-            End Using
+            CDecoder.Execute(mCon, "insert into license(sid, pass_code, expire_date, regist_time) values(@sid, @passCode, @expireDate, @now)",
+                             "@sid", reply(1).Trim, "@passCode", pPassCode, "@expireDate", reply(2).Trim, "@now", Now.ToString("yyyy-MM-dd HH:mm:ss"))
         End If
         Return rtn
     End Function
 
     Private Function StoredLicense() As DataRow
-        Dim table As New DataTable
-        Using adapter As New SQLiteDataAdapter("select sid, pass_code, expire_date from license order by regist_time desc limit 1", mCon)
-            adapter.Fill(table)
-        End Using
+        Dim table As DataTable = CDecoder.Query(mCon, "select sid, pass_code, expire_date from license order by regist_time desc limit 1")
         If table.Rows.Count = 0 Then
             Return Nothing
         End If

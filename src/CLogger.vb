@@ -41,13 +41,8 @@ Public Class CLogger
         Catch ex As Exception
         End Try
         Try
-            Using com As New SQLiteCommand("insert into pg_log(log_time, status, message, posted) values(@now, @status, @message, @posted)", mCon)
-                com.Parameters.AddWithValue("@now", Now.ToString("yyyy-MM-dd HH:mm:ss"))
-                com.Parameters.AddWithValue("@status", pStatus)
-                com.Parameters.AddWithValue("@message", pMessage)
-                com.Parameters.AddWithValue("@posted", If(posted, 1, 0))
-                com.ExecuteNonQuery()
-            End Using
+            CDecoder.Execute(mCon, "insert into pg_log(log_time, status, message, posted) values(@now, @status, @message, @posted)",
+                             "@now", Now.ToString("yyyy-MM-dd HH:mm:ss"), "@status", pStatus, "@message", pMessage, "@posted", If(posted, 1, 0))
         Catch ex As Exception
         End Try
         Return posted

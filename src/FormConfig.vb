@@ -55,11 +55,7 @@ Public Class FormConfig
     End Sub
 
     Private Sub LoadTPList()
-        Dim table As New DataTable
-        Using com As New SQLiteDataAdapter("select tp_no TPNum, class Class, driver_name Driver, driver_name_sub DriverSub, team Team, data_hide Hide from m_tp order by tp_no", Connection)
-            com.Fill(table)
-        End Using
-        DataGridViewTP.DataSource = table
+        DataGridViewTP.DataSource = CDecoder.Query(Connection, "select tp_no TPNum, class Class, driver_name Driver, driver_name_sub DriverSub, team Team, data_hide Hide from m_tp order by tp_no")
     End Sub
 
     Private Sub ButtonOK_Click(sender As Object, e As EventArgs) Handles ButtonOK.Click

@@ -1,5 +1,3 @@
-Imports System.Data.SQLite
-
 ''' <summary>
 ''' Edit Lap: sets one lap of a finished session OK or NG and recomputes the session summary.
 ''' </summary>
@@ -11,12 +9,8 @@ Public Class FormLap
     Public Sub SetLap(sessionId As String, lap As String)
         mSessionId = sessionId
         mLap = lap
-        Dim table As New DataTable
-        Using com As New SQLiteDataAdapter("select h.tp_no, m.driver_name, h.session_start_time, d.lap, cast(d.lap_time as real)/1000 lap_time, d.error_flg from session_d d join session_h h on d.session_id = h.session_id left join m_tp m on h.tp_no = m.tp_no where d.session_id = @sessionId and d.lap = @lap", FormMain.con)
-            com.SelectCommand.Parameters.AddWithValue("@sessionId", sessionId)
-            com.SelectCommand.Parameters.AddWithValue("@lap", lap)
-            com.Fill(table)
-        End Using
+        Dim table As DataTable = CDecoder.Query(FormMain.con, "select h.tp_no, m.driver_name, h.session_start_time, d.lap, cast(d.lap_time as real)/1000 lap_time, d.error_flg from session_d d join session_h h on d.session_id = h.session_id left join m_tp m on h.tp_no = m.tp_no where d.session_id = @sessionId and d.lap = @lap",
+                                                "@sessionId", sessionId, "@lap", lap)
         With table.Rows(0)
             LabelTPNumValue.Text = .Item("tp_no").ToString
             LabelDriverValue.Text = .Item("driver_name").ToString
@@ -29,12 +23,8 @@ Public Class FormLap
     End Sub
 
     Private Sub ButtonSave_Click(sender As Object, e As EventArgs) Handles ButtonSave.Click
-        Using com As New SQLiteCommand("update session_d set error_flg = @errorFlg where session_id = @sessionId and lap = @lap", FormMain.con)
-            com.Parameters.AddWithValue("@errorFlg", If(RadioButtonNG.Checked, 1, 0))
-            com.Parameters.AddWithValue("@sessionId", mSessionId)
-            com.Parameters.AddWithValue("@lap", mLap)
-            com.ExecuteNonQuery()
-        End Using
+        CDecoder.Execute(FormMain.con, "update session_d set error_flg = @errorFlg where session_id = @sessionId and lap = @lap",
+                         "@errorFlg", If(RadioButtonNG.Checked, 1, 0), "@sessionId", mSessionId, "@lap", mLap)
         CDecoder.UpdateSessionSummary(FormMain.con, mSessionId)
         DialogResult = DialogResult.OK
     End Sub

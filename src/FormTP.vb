@@ -1,5 +1,3 @@
-Imports System.Data.SQLite
-
 ''' <summary>
 ''' Register Name: the m_tp row of one transponder. The hide flag can be changed only in admin
 ''' mode (from Config).
@@ -13,11 +11,7 @@ Public Class FormTP
     ''' </summary>
     Public Sub SetTPNum(tpNum As String)
         TextBoxTPNum.Text = tpNum
-        Dim table As New DataTable
-        Using com As New SQLiteDataAdapter("select class, driver_name, driver_name_sub, team, data_hide from m_tp where tp_no = @tpNo", FormMain.con)
-            com.SelectCommand.Parameters.AddWithValue("@tpNo", tpNum)
-            com.Fill(table)
-        End Using
+        Dim table As DataTable = CDecoder.Query(FormMain.con, "select class, driver_name, driver_name_sub, team, data_hide from m_tp where tp_no = @tpNo", "@tpNo", tpNum)
         If table.Rows.Count > 0 Then
             TextBoxClass.Text = table.Rows(0)("class").ToString
             TextBoxDriverName.Text = table.Rows(0)("driver_name").ToString
@@ -39,15 +33,9 @@ Public Class FormTP
     End Sub
 
     Private Sub ButtonSave_Click(sender As Object, e As EventArgs) Handles ButtonSave.Click
-        Using com As New SQLiteCommand("insert or replace into m_tp(tp_no, class, driver_name, driver_name_sub, team, data_hide) values(@tpNo, @class, @driverName, @driverNameSub, @team, @hide)", FormMain.con)
-            com.Parameters.AddWithValue("@tpNo", TextBoxTPNum.Text)
-            com.Parameters.AddWithValue("@class", TextBoxClass.Text)
-            com.Parameters.AddWithValue("@driverName", TextBoxDriverName.Text)
-            com.Parameters.AddWithValue("@driverNameSub", TextBoxDriverNameSub.Text)
-            com.Parameters.AddWithValue("@team", TextBoxTeam.Text)
-            com.Parameters.AddWithValue("@hide", If(CheckBoxHide.Checked, 1, 0))
-            com.ExecuteNonQuery()
-        End Using
+        CDecoder.Execute(FormMain.con, "insert or replace into m_tp(tp_no, class, driver_name, driver_name_sub, team, data_hide) values(@tpNo, @class, @driverName, @driverNameSub, @team, @hide)",
+                         "@tpNo", TextBoxTPNum.Text, "@class", TextBoxClass.Text, "@driverName", TextBoxDriverName.Text,
+                         "@driverNameSub", TextBoxDriverNameSub.Text, "@team", TextBoxTeam.Text, "@hide", If(CheckBoxHide.Checked, 1, 0))
         DialogResult = DialogResult.OK
     End Sub
 

@@ -77,7 +77,7 @@ Public MustInherit Class TestBase
         Settings.Reset()
         Settings.firstBoot = False
         Sql("delete from session_d; delete from session_h; delete from m_tp; delete from license; delete from last_use; delete from pg_log")
-        Execute(Decoder.DBConnectionNoise, "delete from noise_data")
+        CDecoder.Execute(Decoder.DBConnectionNoise, "delete from noise_data")
         Decoder.PassListQ.Clear()
         Decoder.MarqueeQ.Clear()
         Forms.FormMain = Nothing
@@ -123,24 +123,11 @@ Public MustInherit Class TestBase
     '******** data ********
 
     Public Shared Function Sql(pSql As String, ParamArray pParams() As Object) As Integer
-        Return Execute(FormMain.con, pSql, pParams)
-    End Function
-
-    Private Shared Function Execute(pCon As SQLiteConnection, pSql As String, ParamArray pParams() As Object) As Integer
-        Using com As New SQLiteCommand(pSql, pCon)
-            For i As Integer = 0 To pParams.Length - 1
-                com.Parameters.AddWithValue("@p" + i.ToString, pParams(i))
-            Next
-            Return com.ExecuteNonQuery()
-        End Using
+        Return CDecoder.Execute(FormMain.con, pSql, pParams.SelectMany(Function(v, i) {"@p" + i.ToString, v}).ToArray)
     End Function
 
     Public Shared Function Table(pSql As String, Optional pCon As SQLiteConnection = Nothing) As DataTable
-        Dim result As New DataTable
-        Using adapter As New SQLiteDataAdapter(pSql, If(pCon, FormMain.con))
-            adapter.Fill(result)
-        End Using
-        Return result
+        Return CDecoder.Query(If(pCon, FormMain.con), pSql)
     End Function
 
     Public Shared Function Scalar(pSql As String) As Object

@@ -140,9 +140,7 @@ Public Class CDecoder
     ''' </summary>
     Friend Shared Function Execute(pCon As SQLiteConnection, pSql As String, ParamArray pParams() As Object) As Integer
         Using com As New SQLiteCommand(pSql, pCon)
-            For i As Integer = 0 To pParams.Length - 2 Step 2
-                com.Parameters.AddWithValue(pParams(i), pParams(i + 1))
-            Next
+            AddParams(com, pParams)
             Return com.ExecuteNonQuery()
         End Using
     End Function
@@ -153,13 +151,17 @@ Public Class CDecoder
     Friend Shared Function Query(pCon As SQLiteConnection, pSql As String, ParamArray pParams() As Object) As DataTable
         Dim table As New DataTable
         Using adapter As New SQLiteDataAdapter(pSql, pCon)
-            For i As Integer = 0 To pParams.Length - 2 Step 2
-                adapter.SelectCommand.Parameters.AddWithValue(pParams(i), pParams(i + 1))
-            Next
+            AddParams(adapter.SelectCommand, pParams)
             adapter.Fill(table)
         End Using
         Return table
     End Function
+
+    Private Shared Sub AddParams(pCom As SQLiteCommand, pParams() As Object)
+        For i As Integer = 0 To pParams.Length - 2 Step 2
+            pCom.Parameters.AddWithValue(pParams(i), pParams(i + 1))
+        Next
+    End Sub
 
     '******************** Port **************************************************
 

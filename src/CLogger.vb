@@ -36,7 +36,7 @@ Public Class CLogger
         Dim posted As Boolean = False
         Try
             posted = CNetwork.Post(pPath, New NameValueCollection From {
-                {"app", mAppCode.ToString}, {"host", Net.Dns.GetHostName()}, {"sid", mLicense.SID},
+                {"app", mAppCode.ToString}, {"host", New CPCInfo().HostName}, {"sid", mLicense.SID},
                 {pKind, pStatus}, {"message", pMessage}}) = "OK"
         Catch ex As Exception
         End Try

@@ -4,6 +4,7 @@
 # 127.0.0.1, see App.config), a socat pty pair whose one end is linked as /dev/ttyUSB0 with the
 # decoder stand-in on the other end (passings are typed into the FIFO run/passings), then the
 # program under Mono in run/ (its working directory: LapData.db, NoiseData.db, logo.png).
+# $HOME/Desktop is made when missing: the driver list export writes there.
 # The program's exit code is returned; the stand-ins are stopped when it ends.
 set -u
 cd "$(dirname "$0")/.."
@@ -12,7 +13,7 @@ dotnet build src/Practice2.vbproj -v q -nologo >/dev/null &&
   dotnet build stubs/ServiceStandIn/ServiceStandIn.vbproj -v q -nologo >/dev/null &&
   dotnet build stubs/DecoderStandIn/DecoderStandIn.vbproj -v q -nologo >/dev/null &&
   gcc -shared -fPIC -O2 -o stubs/ptyshim.so stubs/ptyshim.c -ldl || exit 1
-mkdir -p run && cd run
+mkdir -p run "$HOME/Desktop" && cd run
 [ -f messages.txt ] || cp "$top/stubs/messages.txt" .
 pids=""
 trap 'kill $pids 2>/dev/null' EXIT

@@ -51,6 +51,24 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Sub FirstBootSaveKeepsTheDefaultSettings()
+        OnUi(Sub()
+                 ' The user.config of this user: Mono's settings provider keeps its own path.
+                 Dim mono As Type = Type.GetType("System.Configuration.CustomizableFileSettingsProvider, System")
+                 File.Delete(If(mono Is Nothing, Configuration.ConfigurationManager.OpenExeConfiguration(Configuration.ConfigurationUserLevel.PerUserRoamingAndLocal).FilePath,
+                                mono.GetProperty("UserLocalFullPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)))
+                 Settings.Reload()
+                 Settings.Upgrade()
+                 Settings.firstBoot = False
+                 Settings.Save()
+                 Settings.Reload()
+                 Assert.Equal("0000", Settings.configPasswd)
+                 Assert.Equal(Settings.Properties("mailAddress").DefaultValue, Settings.mailAddress)
+                 Assert.Equal(Settings.Properties("trackName").DefaultValue, Settings.trackName)
+             End Sub)
+    End Sub
+
+    <Fact>
     Sub ShutdownSavesClosesPortEndsSessionsAndClosesDBs()
         OnUi(Sub()
                  Laps(1118533, 0, 15.2)

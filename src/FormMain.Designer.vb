@@ -309,7 +309,7 @@ Partial Class FormMain
         '
         Me.ComboBoxMainClassSelect.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxMainClassSelect.FormattingEnabled = True
-        Me.ComboBoxMainClassSelect.Items.AddRange(New Object() {"< ALL >", "< Run Only >"})
+        Me.ComboBoxMainClassSelect.Items.AddRange(New Object() {"< ALL >", "< RUN >"})
         Me.ComboBoxMainClassSelect.Location = New System.Drawing.Point(78, 172)
         Me.ComboBoxMainClassSelect.Name = "ComboBoxMainClassSelect"
         Me.ComboBoxMainClassSelect.Size = New System.Drawing.Size(114, 20)

@@ -293,6 +293,9 @@ Public Class FormMain
             If mDecoder.DirtyFlg = False Then
                 Return
             End If
+            ' UpdateView1 skips the refresh while the driver list's scroll bar holds capture, so
+            ' the flag stays set for a later tick.
+            If CheckCapturedView1() Then Return
 
             UpdateView1()
 
@@ -327,8 +330,8 @@ Public Class FormMain
                 End If
             End If
 
-            ' Cleared only after a full refresh. An exception skips this line, so the next tick
-            ' tries again.
+            ' Cleared only after a refresh. An exception in this tick skips this line, so the next
+            ' tick tries again.
             mDecoder.DirtyFlg = False
         Catch ex As Exception
             mLogger.PostExceptionLog("TimerView1_Tick", ex.Message)
@@ -501,9 +504,10 @@ Public Class FormMain
             Dim subSqlOrderby As String
 
             ' Per transponder: Run counts sessions, and BestLap, Cont3 and AveLap are minimums
-            ' over sessions converted from milliseconds (15234 becomes 15.234). R is 'R' only when
-            ' exactly one session has run_flg set.
-            subSqlStart = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, m_tp.driver_name_sub driver_name_sub, m_tp.team Team, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(min( session_h.best_lap) as real)/1000 BestLap, cast(min( session_h.cont_best_lap) as real)/1000 Cont3, cast(min( session_h.ave_lap) as real)/1000 AveLap, case when sum(run_flg)=1 then 'R' else '' end R, m_tp.data_hide hide from session_h left join m_tp on session_h.tp_no=m_tp.tp_no"
+            ' over sessions converted from milliseconds (15234 becomes 15.234). BestLap skips the
+            ' sessions without an OK lap (best_lap 0), and is 0 only when none has one. R is 'R'
+            ' only when exactly one session has run_flg set.
+            subSqlStart = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, m_tp.driver_name_sub driver_name_sub, m_tp.team Team, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(ifnull(min(nullif(session_h.best_lap, 0)), 0) as real)/1000 BestLap, cast(min( session_h.cont_best_lap) as real)/1000 Cont3, cast(min( session_h.ave_lap) as real)/1000 AveLap, case when sum(run_flg)=1 then 'R' else '' end R, m_tp.data_hide hide from session_h left join m_tp on session_h.tp_no=m_tp.tp_no"
             subSqlWhere = ""
             subSqlGroup = " group by session_h.tp_no"
             subSqlOrderby = " order by BestLap"
@@ -901,7 +905,8 @@ Public Class FormMain
                 c.SortMode = DataGridViewColumnSortMode.NotSortable
             Next
 
-            ' One shared strikeout style for the Lap, Time and LapTime cells of NG laps.
+            ' A strikeout style for the Lap, Time and LapTime cells of NG laps. Each cell gets its own
+            ' copy, so the miss check's colour on one LapTime cell stays in that cell.
             Dim style As New DataGridViewCellStyle
             style.Font = New Font(
                 DataGridView3.Font,
@@ -911,15 +916,18 @@ Public Class FormMain
             With dataTable3
                 For x = 0 To .Rows.Count - 1
                     If .Rows(x)("Stat") = "NG" Then
-                        DataGridView3.Item("Lap", x).Style = style
-                        DataGridView3.Item("Time", x).Style = style
-                        DataGridView3.Item("LapTime", x).Style = style
+                        DataGridView3.Item("Lap", x).Style = style.Clone()
+                        DataGridView3.Item("Time", x).Style = style.Clone()
+                        DataGridView3.Item("LapTime", x).Style = style.Clone()
                     End If
                 Next
             End With
             ' best_lap_at of the selected session is used directly as a row index. This holds
-            ' because row 0 is lap 0 and rows are ordered by lap.
-            DataGridView3.Rows(DataGridView2.SelectedRows(0).Cells("at").Value).Cells("LapTime").Style.BackColor = Color.Yellow
+            ' because row 0 is lap 0 and rows are ordered by lap. It is 0 while the session has no
+            ' OK lap, and then no lap is marked.
+            If DataGridView2.SelectedRows(0).Cells("at").Value > 0 Then
+                DataGridView3.Rows(DataGridView2.SelectedRows(0).Cells("at").Value).Cells("LapTime").Style.BackColor = Color.Yellow
+            End If
         Catch ex As Exception
             mLogger.PostExceptionLog("UpdateView3", ex.Message)
         End Try
@@ -1617,7 +1625,7 @@ Public Class FormMain
                 End If
             End If
         Catch ex As Exception
-            mLogger.PostPGStatus("ToolStripMenuMailSend_Click", ex.Message)
+            mLogger.PostExceptionLog("ToolStripMenuMailSend_Click", ex.Message)
         End Try
     End Sub
 

@@ -155,7 +155,7 @@ Public Class DialogTests
     <Fact>
     Sub EditLapMarksALapNGAndRecomputesTheSession()
         OnUi(Sub()
-                 Laps(1118533, 0, 15.0, 14.0, 16.0, 15.5)
+                 Laps(1118533, 0, 15.0, 18.0, 16.0, 15.5)
                  [Call]("TimerUpdateView1_Tick")
                  Form.DataGridView1.Rows(0).Selected = True
                  Dim drill = Sub(pRow As Integer)
@@ -178,14 +178,17 @@ Public Class DialogTests
                  drill(2)
                  Assert.True(wasOK)
                  Dim h As DataRow = Table("select best_lap, best_lap_at, cont_best_lap from session_h").Rows(0)
-                 Assert.Equal({15000L, 1L, 348333L}, {h(0), h(1), h(2)})
+                 Assert.Equal({15000L, 1L, 349666L}, {h(0), h(1), h(2)})
                  Dim g As DataGridView = Form.DataGridView3
-                 Assert.Equal("348.333", g.Rows(4).Cells("Cont3").Value)
+                 Assert.Equal("349.666", g.Rows(4).Cells("Cont3").Value)
                  Assert.Equal(Color.Yellow, g.Rows(1).Cells("LapTime").Style.BackColor)
                  Assert.NotEqual(Color.Yellow, g.Rows(2).Cells("LapTime").Style.BackColor)
                  For Each c As String In {"Lap", "Time", "LapTime"}
                      Assert.True(g.Rows(2).Cells(c).Style.Font.Strikeout)
                  Next
+                 ' The NG lap is more than 10% over the average: red in its LapTime cell alone.
+                 Assert.Equal(Color.Red, g.Rows(2).Cells("LapTime").Style.BackColor)
+                 Assert.NotEqual(Color.Red, g.Rows(2).Cells("Lap").Style.BackColor)
              End Sub)
     End Sub
 

@@ -21,6 +21,18 @@ Public Class TimingTests
                  Assert.Equal("Noise 15", Form.TextBoxNoise.Text)
                  [Call]("TimerUpdateView1_Tick")
                  Assert.Equal("7|5|15|R", Cells(Form.DataGridView1.Rows(0), "TPNum", "Laps", "BestLap", "R"))
+                 ' A new session of lap 0 only keeps the driver's best lap.
+                 Laps(7, 146000)
+                 [Call]("TimerUpdateView1_Tick")
+                 Assert.Equal("7|5|15|R", Cells(Form.DataGridView1.Rows(0), "TPNum", "Laps", "BestLap", "R"))
+                 ' A passing while the driver list's scroll bar holds capture shows once it is let go.
+                 Dim bar As VScrollBar = Form.DataGridView1.Controls.OfType(Of VScrollBar).First
+                 bar.Capture = True
+                 Laps(9, 0)
+                 [Call]("TimerUpdateView1_Tick")
+                 bar.Capture = False
+                 [Call]("TimerUpdateView1_Tick")
+                 Assert.Equal(3, Form.DataGridView1.Rows.Count)
 
                  Decoder.SerialConnect("/dev/does-not-exist", True)
                  [Call]("TimerUpdateClock_Tick")
@@ -85,6 +97,11 @@ Public Class TimingTests
                  Assert.Equal(8, g3.Rows.Count)
                  Assert.Equal(",Yellow,0,0,0,0,Pink,Red", LapColours(g3))
                  Assert.Equal(7, Form.ChartLap3.Series(0).Points.Count)
+                 ' A session without an OK lap marks no lap as best.
+                 Form.DataGridView2.Rows(1).Selected = True
+                 [Call]("DataGridView2_CellClick", Nothing, Nothing)
+                 Assert.Equal(1, g3.Rows.Count)
+                 Assert.NotEqual(Color.Yellow, g3.Item("LapTime", 0).Style.BackColor)
              End Sub)
     End Sub
 
@@ -98,6 +115,8 @@ Public Class TimingTests
                  Sql("update session_h set run_flg = 0 where tp_no = 2")
                  Sql("insert into session_h(tp_no, session_start_time, laps, best_lap, cont_best_lap, ave_lap, run_flg) values(4, @p0, 1, 19000, 679999, 19000, 0)", Now.AddDays(-1).ToString("yyyy-MM-dd HH:mm:ss"))
                  Assert.Equal("1,2,3/3", Shown())
+                 Form.ComboBoxMainClassSelect.SelectedIndex = 1 ' the designer's list, before any rebuild
+                 Assert.Equal("1,3/2", Shown())
                  [Call]("ComboBoxMainClassSelect_MouseDown", Nothing, Nothing)
                  Assert.Equal("< ALL >,< RUN >,F1,GT", Items(Form.ComboBoxMainClassSelect))
                  Form.ComboBoxMainClassSelect.SelectedItem = "< RUN >"

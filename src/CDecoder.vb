@@ -46,7 +46,7 @@ Public Class CDecoder
 
     Public RaceMode As RaceModeType = RaceModeType.None
     Public RaceStatus As RaceStatusType = RaceStatusType.rsSetup
-    Public SartMode As StartModeType = StartModeType.smStagger
+    Public StartMode As StartModeType = StartModeType.smStagger
     Public StartTime As DateTime
     Public RaceTime As Integer
     Public RaceLaps As Integer

@@ -21,14 +21,14 @@ Public Class FormMain
     Dim TodayStr As String = DateTime.Today.ToString("yyyy-MM-dd 00:00:00")
 
     ''' <summary>
-    ''' Field initialisers run in order. mLogger needs mLicense and mAddMgs needs mPCInfo, so these
+    ''' Field initialisers run in order. mLogger needs mLicense and mAddMsg needs mPCInfo, so these
     ''' lines must keep this order. The connection is handed over before DBOpen runs in
     ''' FormMain_Load.
     ''' </summary>
     Dim mLicense As New CLicense(mDecoder.DBConnectionLap, CLicense.AppCodeType.Practice)
     Dim mLogger As New CLogger(mLicense, mDecoder.DBConnectionLap, CLogger.AppCodeType.Practice)
     Dim mPCInfo As New CPCInfo
-    Dim mAddMgs As New CAddMsg(mPCInfo.CurrentCultureName, CAddMsg.AppCodeType.Practice)
+    Dim mAddMsg As New CAddMsg(mPCInfo.CurrentCultureName, CAddMsg.AppCodeType.Practice)
 
     ''' <summary>
     ''' Startup order: single-instance check, lap DB open, old-data purge, decoder port, licence
@@ -101,7 +101,7 @@ Public Class FormMain
         End If
 
         TextBoxMarquee.ForeColor = Color.White
-        TextBoxMarquee.Text = mAddMgs.GetStartupMessage()
+        TextBoxMarquee.Text = mAddMsg.GetStartupMessage()
 
         ' Runs once: Upgrade merges previously saved user settings, then firstBoot is cleared and
         ' saved.
@@ -396,7 +396,7 @@ Public Class FormMain
 
                 Case CDecoder.RaceModeType.LAP
 
-                    Select Case mDecoder.SartMode
+                    Select Case mDecoder.StartMode
                         Case CDecoder.StartModeType.smStagger
                             Select Case mDecoder.RaceStatus
 
@@ -1262,7 +1262,7 @@ Public Class FormMain
     Private Sub TimerADMessage_Tick(sender As Object, e As EventArgs) Handles TimerADMessage.Tick
 
         Dim msg As String
-        msg = mAddMgs.GetADMessage
+        msg = mAddMsg.GetADMessage
         ' An empty message stops the timer for the rest of the run.
         If msg = "" Then
             TimerADMessage.Stop()

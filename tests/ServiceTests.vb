@@ -53,7 +53,7 @@ Public Class ServiceTests
     <Fact>
     Sub StartupMessageThenAdsUntilNoneLeft()
         OnUi(Sub()
-                 Dim msgs As CAddMsg = FieldOf(Form, "mAddMgs")
+                 Dim msgs As CAddMsg = FieldOf(Form, "mAddMsg")
                  Assert.Equal("Welcome", msgs.GetStartupMessage())
                  Form.TimerADMessage.Start()
                  For Each ad In {"Ad one", "Ad two"}

@@ -1010,34 +1010,34 @@ Public Class FormMain
                 End If
             End If
 
-            Dim t As Double
+            Dim sumOfSquares As Double
             Dim x As Integer
-            Dim y As Double
+            Dim deviation As Double
 
             ' Row 0 (lap 0) is not plotted.
             For x = 1 To dataTable3.Rows.Count - 1
                 ChartLap3.Series(0).Points.Add(dataTable3.Rows(x)("LapTime"))
-                t += (dataTable3.Rows(x)("LapTime") - avLap) * (dataTable3.Rows(x)("LapTime") - avLap)
+                sumOfSquares += (dataTable3.Rows(x)("LapTime") - avLap) * (dataTable3.Rows(x)("LapTime") - avLap)
             Next
 
             ' Standard deviation about the session AveLap taken from DataGridView2, not about the
             ' mean of these rows. The divisor is the lap count without row 0. With only row 0 this
             ' is 0/0, which gives NaN, and then no lap is marked pink.
-            y = Math.Sqrt(t / (dataTable3.Rows.Count - 1))
+            deviation = Math.Sqrt(sumOfSquares / (dataTable3.Rows.Count - 1))
 
-            UpdateView3MissCheck(y, avLap)
+            UpdateView3MissCheck(deviation, avLap)
         Catch ex As Exception
             mLogger.PostExceptionLog("UpdateChartLap3", ex.Message)
         End Try
     End Sub
 
-    Sub UpdateView3MissCheck(pPhai As Double, pAvLap As Double)
+    Sub UpdateView3MissCheck(pDeviation As Double, pAvLap As Double)
         Dim x As Integer
         ' Pink when a lap is more than one deviation above average. Red when it is more than 10%
         ' above average; that test runs second, so red wins. Average 16.0 and deviation 0.5 make
         ' 16.6 pink and 17.7 red (limit 17.6). Column 3 is LapTime.
         For x = 1 To dataTable3.Rows.Count - 1
-            If (dataTable3.Rows(x)("LapTime") > pAvLap + pPhai) Then
+            If (dataTable3.Rows(x)("LapTime") > pAvLap + pDeviation) Then
                 DataGridView3.Item(3, x).Style.BackColor = Color.Pink
             End If
             If (dataTable3.Rows(x)("LapTime") > pAvLap + pAvLap * 0.1) Then
@@ -1209,8 +1209,8 @@ Public Class FormMain
         ' A pink "R" marks a driver with a running session.
         If DG.Columns(e.ColumnIndex).Name = "R" Then
             If TypeOf (e.Value) Is String Then
-                Dim betInfo As String = DirectCast(e.Value, String)
-                If betInfo = "R" Then
+                Dim runMark As String = DirectCast(e.Value, String)
+                If runMark = "R" Then
                     e.CellStyle.BackColor = Color.Pink
                 End If
             End If
@@ -1282,7 +1282,7 @@ Public Class FormMain
             Dim x As Integer
             Dim y As Integer
             Dim classSql As String
-            Dim cssoSql As String
+            Dim secretSql As String
             Dim sql As String
             If ComboBoxBestLapClassSelect.Text = "< ALL >" Then
                 classSql = ""
@@ -1290,20 +1290,20 @@ Public Class FormMain
                 classSql = " and m_tp.class=@className "
             End If
 
-            cssoSql = ""
+            secretSql = ""
             If My.Settings.secretMode Then
-                cssoSql = " and (m_tp.data_hide = 0 or m_tp.data_hide is null)"
+                secretSql = " and (m_tp.data_hide = 0 or m_tp.data_hide is null)"
             End If
 
             If ComboBoxBestLapDateSelect.Text = "< Today >" Then
                 If My.Settings.displayData = 0 Then
                     ' Sessions with 0 laps are left out of the best lap.
-                    sql = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(min(case when session_h.laps=0 then null else session_h.best_lap end) as real)/1000 BestLap, case when sum(run_flg)=1 then 'R' else '' end R from session_h left join m_tp on session_h.tp_no=m_tp.tp_no where session_h.session_start_time > date('now', 'localtime') " + classSql + cssoSql + " group by session_h.tp_no order by BestLap"
+                    sql = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(min(case when session_h.laps=0 then null else session_h.best_lap end) as real)/1000 BestLap, case when sum(run_flg)=1 then 'R' else '' end R from session_h left join m_tp on session_h.tp_no=m_tp.tp_no where session_h.session_start_time > date('now', 'localtime') " + classSql + secretSql + " group by session_h.tp_no order by BestLap"
                 Else
-                    sql = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(min(case when session_h.laps=0 then null else session_h.best_lap end) as real)/1000 BestLap, case when sum(run_flg)=1 then 'R' else '' end R from session_h left join m_tp on session_h.tp_no=m_tp.tp_no where session_h.session_start_time > '" + TodayStr + "'  " + classSql + cssoSql + " group by session_h.tp_no order by BestLap"
+                    sql = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(min(case when session_h.laps=0 then null else session_h.best_lap end) as real)/1000 BestLap, case when sum(run_flg)=1 then 'R' else '' end R from session_h left join m_tp on session_h.tp_no=m_tp.tp_no where session_h.session_start_time > '" + TodayStr + "'  " + classSql + secretSql + " group by session_h.tp_no order by BestLap"
                 End If
             Else
-                sql = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(min(case when session_h.laps=0 then null else session_h.best_lap end) as real)/1000 BestLap, case when sum(run_flg)=1 then 'R' else '' end R from session_h left join m_tp on session_h.tp_no=m_tp.tp_no where date(session_h.session_start_time) = @selDate  " + classSql + cssoSql + " group by session_h.tp_no order by BestLap"
+                sql = "select session_h.tp_no TPNum, m_tp.class Class, m_tp.driver_name Driver, count(session_h.session_id) Run, sum(session_h.laps) Laps, cast(min(case when session_h.laps=0 then null else session_h.best_lap end) as real)/1000 BestLap, case when sum(run_flg)=1 then 'R' else '' end R from session_h left join m_tp on session_h.tp_no=m_tp.tp_no where date(session_h.session_start_time) = @selDate  " + classSql + secretSql + " group by session_h.tp_no order by BestLap"
             End If
 
             com = New SQLiteDataAdapter(sql, mDecoder.DBConnectionLap)

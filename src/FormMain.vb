@@ -162,9 +162,8 @@ Public Class FormMain
     End Function
 
     Private Sub PrintVerNameAndTrackName()
-        Dim g_Version As String = ""
         Dim fvi As FileVersionInfo = FileVersionInfo.GetVersionInfo(Reflection.Assembly.GetExecutingAssembly.Location)
-        g_Version = fvi.FileVersion
+        Dim version As String = fvi.FileVersion
         ' The default track name is replaced by the host name, and My.Settings.Save on closing
         ' stores it.
         If My.Settings.trackName = "My Track Name" Then
@@ -172,7 +171,7 @@ Public Class FormMain
         End If
 
         ' Appends to the title, so this runs once per form.
-        Me.Text = Me.Text + "  " + g_Version
+        Me.Text = Me.Text + "  " + version
         Me.Text = Me.Text + "  " + My.Settings.trackName
 
     End Sub
@@ -248,15 +247,11 @@ Public Class FormMain
         ' so only the last one of a tick stays visible. No Interval is set, so the default 100 ms
         ' applies.
         While mDecoder.MarqueeQ.Count > 0
-            Dim tmpMarquee As MarqueeData
-            tmpMarquee = mDecoder.MarqueeQ.Dequeue
-            AddMarquee(tmpMarquee)
+            AddMarquee(mDecoder.MarqueeQ.Dequeue)
         End While
 
         While mDecoder.PassListQ.Count > 0
-            Dim tmpPassData As PassingDataForDisplay
-            tmpPassData = mDecoder.PassListQ.Dequeue
-            PrintPassing(tmpPassData)
+            PrintPassing(mDecoder.PassListQ.Dequeue)
         End While
 
         TextBoxNoise.Text = mDecoder.NoiseStatStr
@@ -1051,13 +1046,13 @@ Public Class FormMain
     ''' </summary>
     Private Function CheckCapturedView1() As Boolean
         Dim v As VScrollBar = Nothing
-        For Each c As Control In (DataGridView1.Controls)
+        For Each c As Control In DataGridView1.Controls
             If TypeOf c Is VScrollBar Then
                 v = DirectCast(c, VScrollBar)
                 Exit For
             End If
         Next
-        If Not (v Is Nothing) = True And v.Capture = True Then
+        If v IsNot Nothing And v.Capture Then
             Return True
         End If
         Return False
@@ -1065,13 +1060,13 @@ Public Class FormMain
 
     Private Function CheckCapturedView2() As Boolean
         Dim v As VScrollBar = Nothing
-        For Each c As Control In (DataGridView2.Controls)
+        For Each c As Control In DataGridView2.Controls
             If TypeOf c Is VScrollBar Then
                 v = DirectCast(c, VScrollBar)
                 Exit For
             End If
         Next
-        If Not (v Is Nothing) = True And v.Capture = True Then
+        If v IsNot Nothing And v.Capture Then
             Return True
         End If
         Return False
@@ -1079,13 +1074,13 @@ Public Class FormMain
 
     Private Function CheckCapturedView3() As Boolean
         Dim v As VScrollBar = Nothing
-        For Each c As Control In (DataGridView3.Controls)
+        For Each c As Control In DataGridView3.Controls
             If TypeOf c Is VScrollBar Then
                 v = DirectCast(c, VScrollBar)
                 Exit For
             End If
         Next
-        If Not (v Is Nothing) = True And v.Capture = True Then
+        If v IsNot Nothing And v.Capture Then
             Return True
         End If
         Return False

@@ -723,35 +723,32 @@ Public Class FormMain
             com.Dispose()
             DataGridView2.DataSource = dataTable2
 
-            ' Columns are addressed by position, so they follow the select list: 0 session_id, 1
-            ' StartTime, 2 Laps, 3 RunTime, 4 BestLap, 5 at, 6 Cont3, 7 AveLap, 8 R. Reordering
-            ' the query shifts every setting below.
-            DataGridView2.Columns(0).Visible = False
-            DataGridView2.Columns(1).Width = 112
-            DataGridView2.Columns(2).Width = 35
-            DataGridView2.Columns(2).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            DataGridView2.Columns(3).Width = 80
-            DataGridView2.Columns(3).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            DataGridView2.Columns(4).Width = 55
-            DataGridView2.Columns(4).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            DataGridView2.Columns(4).DefaultCellStyle.Format = "##0.000"
-            DataGridView2.Columns(5).Width = 20
-            DataGridView2.Columns(5).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            DataGridView2.Columns(6).Width = 55
-            DataGridView2.Columns(6).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            DataGridView2.Columns(6).DefaultCellStyle.Format = "##0.000"
-            DataGridView2.Columns(7).Width = 55
-            DataGridView2.Columns(7).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            DataGridView2.Columns(7).DefaultCellStyle.Format = "##0.000"
+            DataGridView2.Columns("session_id").Visible = False
+            DataGridView2.Columns("StartTime").Width = 112
+            DataGridView2.Columns("Laps").Width = 35
+            DataGridView2.Columns("Laps").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            DataGridView2.Columns("RunTime").Width = 80
+            DataGridView2.Columns("RunTime").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            DataGridView2.Columns("BestLap").Width = 55
+            DataGridView2.Columns("BestLap").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            DataGridView2.Columns("BestLap").DefaultCellStyle.Format = "##0.000"
+            DataGridView2.Columns("at").Width = 20
+            DataGridView2.Columns("at").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            DataGridView2.Columns("Cont3").Width = 55
+            DataGridView2.Columns("Cont3").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            DataGridView2.Columns("Cont3").DefaultCellStyle.Format = "##0.000"
+            DataGridView2.Columns("AveLap").Width = 55
+            DataGridView2.Columns("AveLap").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            DataGridView2.Columns("AveLap").DefaultCellStyle.Format = "##0.000"
             If My.Settings.AddInfo = 0 Then
-                DataGridView2.Columns(6).Visible = True
-                DataGridView2.Columns(7).Visible = False
+                DataGridView2.Columns("Cont3").Visible = True
+                DataGridView2.Columns("AveLap").Visible = False
             Else
-                DataGridView2.Columns(6).Visible = False
-                DataGridView2.Columns(7).Visible = True
+                DataGridView2.Columns("Cont3").Visible = False
+                DataGridView2.Columns("AveLap").Visible = True
             End If
 
-            DataGridView2.Columns(8).Visible = False
+            DataGridView2.Columns("R").Visible = False
 
             'select and scroll pos
             If dataGridClicked2 Then
@@ -1030,13 +1027,13 @@ Public Class FormMain
         Dim x As Integer
         ' Pink when a lap is more than one deviation above average. Red when it is more than 10%
         ' above average; that test runs second, so red wins. Average 16.0 and deviation 0.5 make
-        ' 16.6 pink and 17.7 red (limit 17.6). Column 3 is LapTime.
+        ' 16.6 pink and 17.7 red (limit 17.6).
         For x = 1 To dataTable3.Rows.Count - 1
             If (dataTable3.Rows(x)("LapTime") > pAvLap + pDeviation) Then
-                DataGridView3.Item(3, x).Style.BackColor = Color.Pink
+                DataGridView3.Item("LapTime", x).Style.BackColor = Color.Pink
             End If
             If (dataTable3.Rows(x)("LapTime") > pAvLap + pAvLap * 0.1) Then
-                DataGridView3.Item(3, x).Style.BackColor = Color.Red
+                DataGridView3.Item("LapTime", x).Style.BackColor = Color.Red
             End If
         Next
     End Sub
